@@ -1,0 +1,3 @@
+Public Class MainWindow
+
+End Class

@@ -2,11 +2,21 @@
 XVFB := $(if $(DISPLAY),,xvfb-run -a)
 OUT := src/bin/Debug/net48
 
-test:
-	$(XVFB) dotnet test tests
+STUBS := stubs/talrator.exe stubs/libkernel32.so
+PRELOAD := LD_PRELOAD=$(CURDIR)/stubs/libkernel32.so
 
-run:
+test: $(STUBS)
+	$(XVFB) env $(PRELOAD) dotnet test tests
+
+run: $(STUBS)
 	dotnet build src
-	cd $(OUT) && MONO_IOMAP=all $(XVFB) mono WelnoRix.exe
+	cp stubs/talrator.exe stubs/echipament.txt $(OUT)/
+	cd $(OUT) && MONO_IOMAP=all $(XVFB) env $(PRELOAD) mono WelnoRix.exe
+
+stubs/talrator.exe: stubs/talrator.c
+	gcc -O2 -Wall -o $@ $<
+
+stubs/libkernel32.so: stubs/kernel32.c
+	gcc -O2 -Wall -shared -fPIC -o $@ $<
 
 .PHONY: test run

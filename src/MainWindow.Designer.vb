@@ -25,17 +25,48 @@ Partial Class MainWindow
         Me.components = New System.ComponentModel.Container()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(MainWindow))
         Me.MenuStrip1 = New System.Windows.Forms.MenuStrip()
+        Me.StatusToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ManualToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.AfisareLicentaToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.LicentaTrialFaraCloudToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.txtIesire = New System.Windows.Forms.TextBox()
         Me.NotifyIcon1 = New System.Windows.Forms.NotifyIcon(Me.components)
+        Me.MenuStrip1.SuspendLayout()
         Me.SuspendLayout()
         '
         'MenuStrip1
         '
+        Me.MenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.StatusToolStripMenuItem, Me.ManualToolStripMenuItem})
         Me.MenuStrip1.Location = New System.Drawing.Point(0, 0)
         Me.MenuStrip1.Name = "MenuStrip1"
         Me.MenuStrip1.Size = New System.Drawing.Size(784, 24)
         Me.MenuStrip1.TabIndex = 0
         Me.MenuStrip1.Text = "MenuStrip1"
+        '
+        'StatusToolStripMenuItem
+        '
+        Me.StatusToolStripMenuItem.Name = "StatusToolStripMenuItem"
+        Me.StatusToolStripMenuItem.Size = New System.Drawing.Size(51, 20)
+        Me.StatusToolStripMenuItem.Text = "Status"
+        '
+        'ManualToolStripMenuItem
+        '
+        Me.ManualToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.AfisareLicentaToolStripMenuItem, Me.LicentaTrialFaraCloudToolStripMenuItem})
+        Me.ManualToolStripMenuItem.Name = "ManualToolStripMenuItem"
+        Me.ManualToolStripMenuItem.Size = New System.Drawing.Size(59, 20)
+        Me.ManualToolStripMenuItem.Text = "Manual"
+        '
+        'AfisareLicentaToolStripMenuItem
+        '
+        Me.AfisareLicentaToolStripMenuItem.Name = "AfisareLicentaToolStripMenuItem"
+        Me.AfisareLicentaToolStripMenuItem.Size = New System.Drawing.Size(200, 22)
+        Me.AfisareLicentaToolStripMenuItem.Text = "Afisare licenta"
+        '
+        'LicentaTrialFaraCloudToolStripMenuItem
+        '
+        Me.LicentaTrialFaraCloudToolStripMenuItem.Name = "LicentaTrialFaraCloudToolStripMenuItem"
+        Me.LicentaTrialFaraCloudToolStripMenuItem.Size = New System.Drawing.Size(200, 22)
+        Me.LicentaTrialFaraCloudToolStripMenuItem.Text = "Licenta trial fara Cloud"
         '
         'txtIesire
         '
@@ -68,6 +99,8 @@ Partial Class MainWindow
         Me.Name = "MainWindow"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         Me.Text = "WelnoRix"
+        Me.MenuStrip1.ResumeLayout(False)
+        Me.MenuStrip1.PerformLayout()
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
@@ -75,4 +108,8 @@ Partial Class MainWindow
     Friend WithEvents MenuStrip1 As MenuStrip
     Friend WithEvents txtIesire As TextBox
     Friend WithEvents NotifyIcon1 As NotifyIcon
+    Friend WithEvents StatusToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ManualToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents AfisareLicentaToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents LicentaTrialFaraCloudToolStripMenuItem As ToolStripMenuItem
 End Class

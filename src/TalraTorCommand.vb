@@ -91,9 +91,6 @@ Public Class TalraTorCommand
                                                                 SyncLock outputLines
                                                                     outputLines.Add(args.Data)
                                                                 End SyncLock
-                                                                ' Every non-empty output line goes here, not only
-                                                                ' error lines.
-                                                                TalraTor.AfisareMesajSystemTrayPentruEroareCasa(notify, args.Data)
 
                                                                 bwComanda.ReportProgress(0, New LinieIesireComanda(args.Data, False))
                                                             End Sub
@@ -153,12 +150,15 @@ Public Class TalraTorCommand
     End Sub
 
     Private Sub bwComanda_ProgressChanged(sender As Object, e As System.ComponentModel.ProgressChangedEventArgs) Handles bwComanda.ProgressChanged
-        ' Progress lines are dropped when no line callback was given.
-        If outputLine Is Nothing Then
-            Exit Sub
-        End If
         Dim linie = TryCast(e.UserState, LinieIesireComanda)
         If linie Is Nothing Then
+            Exit Sub
+        End If
+        ' Every non-empty output line goes here, not only error lines. It runs on the caller's
+        ' thread, the only one on which Mono draws the balloon.
+        If Not linie.EsteEroare Then TalraTor.AfisareMesajSystemTrayPentruEroareCasa(notify, linie.Text)
+        ' Progress lines are dropped when no line callback was given.
+        If outputLine Is Nothing Then
             Exit Sub
         End If
 

@@ -136,8 +136,7 @@ Module TalraTor
                 ' The OK check runs only when no error line was found. It then reports every
                 ' non-blank line that lacks ,ok;.
                 If probleme.Count = 0 Then
-                    ' Numbering restarts at zero for this pass.
-                    nr_linie = 0
+                    nr_linie = 1
                     '''Verificam faptul ca orice linie este marcata cu ok.
                     '''Template linie:   MA_FISC;CUI;OP_PRINCIPAL,11234567;OK
                     '''Exemplu         : jurnal.log,MA_FISC;CUI;OP_PRINCIPAL,11234567;OK

@@ -29,6 +29,10 @@ Partial Class MainWindow
         Me.ManualToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.AfisareLicentaToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.LicentaTrialFaraCloudToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.LoguriToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.VerificareRaspunsBonToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.OprireDriverToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.PorturiSerialeToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.txtIesire = New System.Windows.Forms.TextBox()
         Me.NotifyIcon1 = New System.Windows.Forms.NotifyIcon(Me.components)
         Me.MenuStrip1.SuspendLayout()
@@ -36,7 +40,7 @@ Partial Class MainWindow
         '
         'MenuStrip1
         '
-        Me.MenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.StatusToolStripMenuItem, Me.ManualToolStripMenuItem})
+        Me.MenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.StatusToolStripMenuItem, Me.ManualToolStripMenuItem, Me.LoguriToolStripMenuItem, Me.VerificareRaspunsBonToolStripMenuItem, Me.OprireDriverToolStripMenuItem, Me.PorturiSerialeToolStripMenuItem})
         Me.MenuStrip1.Location = New System.Drawing.Point(0, 0)
         Me.MenuStrip1.Name = "MenuStrip1"
         Me.MenuStrip1.Size = New System.Drawing.Size(784, 24)
@@ -67,6 +71,30 @@ Partial Class MainWindow
         Me.LicentaTrialFaraCloudToolStripMenuItem.Name = "LicentaTrialFaraCloudToolStripMenuItem"
         Me.LicentaTrialFaraCloudToolStripMenuItem.Size = New System.Drawing.Size(200, 22)
         Me.LicentaTrialFaraCloudToolStripMenuItem.Text = "Licenta trial fara Cloud"
+        '
+        'LoguriToolStripMenuItem
+        '
+        Me.LoguriToolStripMenuItem.Name = "LoguriToolStripMenuItem"
+        Me.LoguriToolStripMenuItem.Size = New System.Drawing.Size(51, 20)
+        Me.LoguriToolStripMenuItem.Text = "Loguri"
+        '
+        'VerificareRaspunsBonToolStripMenuItem
+        '
+        Me.VerificareRaspunsBonToolStripMenuItem.Name = "VerificareRaspunsBonToolStripMenuItem"
+        Me.VerificareRaspunsBonToolStripMenuItem.Size = New System.Drawing.Size(150, 20)
+        Me.VerificareRaspunsBonToolStripMenuItem.Text = "Verificare raspuns bon..."
+        '
+        'OprireDriverToolStripMenuItem
+        '
+        Me.OprireDriverToolStripMenuItem.Name = "OprireDriverToolStripMenuItem"
+        Me.OprireDriverToolStripMenuItem.Size = New System.Drawing.Size(88, 20)
+        Me.OprireDriverToolStripMenuItem.Text = "Oprire driver"
+        '
+        'PorturiSerialeToolStripMenuItem
+        '
+        Me.PorturiSerialeToolStripMenuItem.Name = "PorturiSerialeToolStripMenuItem"
+        Me.PorturiSerialeToolStripMenuItem.Size = New System.Drawing.Size(98, 20)
+        Me.PorturiSerialeToolStripMenuItem.Text = "Porturi seriale"
         '
         'txtIesire
         '
@@ -112,4 +140,8 @@ Partial Class MainWindow
     Friend WithEvents ManualToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents AfisareLicentaToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents LicentaTrialFaraCloudToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents LoguriToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents VerificareRaspunsBonToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents OprireDriverToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents PorturiSerialeToolStripMenuItem As ToolStripMenuItem
 End Class

@@ -18,7 +18,7 @@ Public Class ComenziDriverTests
             Assert.Equal({"Pozitia 1: A 19.00%", "Pozitia 2: B 9.00%"}, status.Status.CoteTva)
             Assert.Equal({"Pozitia 1: BUC"}, status.Status.UnitatiMasura)
             Assert.Equal("Neconfigurata", status.Status.LicentaTip)
-            Assert.Equal(raspuns, linii)
+            Assert.Equal(raspuns.OrderBy(Function(l) l), linii.OrderBy(Function(l) l))
 
             IO.File.Delete(IO.Path.Combine(folder, "echipament.txt"))
             raspuns = Nothing

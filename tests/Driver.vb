@@ -21,6 +21,8 @@ Friend Module Driver
         IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "talrator.exe"), driver)
         If datele IsNot Nothing Then IO.File.WriteAllText(IO.Path.Combine(folder, "echipament.txt"), datele)
         TalraTor.NumeFisierDriver = driver
+        ' The command's callbacks come back in order on this thread, as on the window's.
+        SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
         Return folder
     End Function
 

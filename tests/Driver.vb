@@ -21,7 +21,7 @@ Friend Module Driver
         IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "talrator.exe"), driver)
         If datele IsNot Nothing Then IO.File.WriteAllText(IO.Path.Combine(folder, "echipament.txt"), datele)
         TalraTor.NumeFisierDriver = driver
-        ' The command's callbacks come back in order on this thread, as on the window's.
+        ' The command's callbacks come back on this thread, as they do on the window's.
         SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
         Return folder
     End Function

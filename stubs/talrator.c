@@ -87,6 +87,13 @@ static int citeste_date(void)
     return 1;
 }
 
+/* Without its data the device does not answer: the driver's text on stdout, and the error. */
+static int fara_echipament(const char *mesaj)
+{
+    puts("Echipamentul nu raspunde: nu exista comunicatie cu casa de marcat.");
+    return eroare(mesaj, "echipamentul nu raspunde");
+}
+
 static const char *valoare(const char *cheie)
 {
     for (int i = 0; i < numar_date; i++)
@@ -111,10 +118,8 @@ static void pozitii(const char *cheie)
 
 static int status(void)
 {
-    if (!citeste_date()) {
-        puts("Echipamentul nu raspunde: nu exista comunicatie cu casa de marcat.");
-        return eroare("Comanda status a esuat", "echipamentul nu raspunde");
-    }
+    if (!citeste_date())
+        return fara_echipament("Comanda status a esuat");
     if (strcmp(valoare("lipsa_hartie"), "da") == 0)
         avertisment("Lipsa hartie! Va rugam schimbati rola! Urmatoarea incercare de tiparire va fi peste 5 secunde!");
     if (strcmp(valoare("capac_deschis"), "da") == 0)
@@ -137,10 +142,8 @@ static int status(void)
 
 static int afisare_licenta(void)
 {
-    if (!citeste_date()) {
-        puts("Echipamentul nu raspunde: nu exista comunicatie cu casa de marcat.");
-        return eroare("Comanda AFISARE_LICENTA a esuat", "echipamentul nu raspunde");
-    }
+    if (!citeste_date())
+        return fara_echipament("Comanda AFISARE_LICENTA a esuat");
     if (valoare("licenta")[0])
         puts(valoare("licenta"));
     else

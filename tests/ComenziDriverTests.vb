@@ -21,10 +21,7 @@ Public Class ComenziDriverTests
             Assert.Equal(raspuns.OrderBy(Function(l) l), linii.OrderBy(Function(l) l))
 
             IO.File.Delete(IO.Path.Combine(folder, "echipament.txt"))
-            raspuns = Nothing
-            Call New TalraTorCommand("-c status", notify).SendCommandToDevice(New RaspunsComanda(Sub(r) raspuns = r))
-            Driver.Asteapta(Function() raspuns IsNot Nothing)
-            status = TalraTor.ProcesareStatusPrimit(raspuns)
+            status = TalraTor.ProcesareStatusPrimit(Driver.Ruleaza("-c status", notify).Continut)
             Assert.Null(status.Status)
             Assert.StartsWith("Echipamentul nu raspunde", status.ErrorMessage)
         End Using

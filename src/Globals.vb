@@ -134,7 +134,7 @@ Module TalraTor
                     nr_linie += 1
                 Next
                 ' The OK check runs only when no error line was found. It then reports every
-                ' non-blank line that lacks ,ok;.
+                ' non-blank line that does not end in ;OK.
                 If probleme.Count = 0 Then
                     nr_linie = 1
                     '''Verificam faptul ca orice linie este marcata cu ok.
@@ -145,7 +145,7 @@ Module TalraTor
                             Continue For
                         End If
                         If String.Compare(linie, vbLf, True) = 0 Then Continue For
-                        If Not linie.ToLower.Contains(",ok;") Then
+                        If Not linie.ToLower.EndsWith(";ok") Then
                             Dim ob As New LinieCuProbleme
                             ob.Continut = linie.Replace(vbLf, String.Empty)
                             ob.NumarLinie = nr_linie

@@ -7,7 +7,7 @@ Public Class BonTests
 
     <Fact>
     Public Sub RaspunsulTextAlBonuluiDaLiniileCuEroare()
-        Dim probleme = TalraTor.ProcesareBonRaspuns(Fisier(".txt", "jurnal.log,MA_FISC;CUI,OK;" & vbCrLf & "jurnal.log,MA_FISC;VINZARE,ER;RW_14" & vbCrLf & "jurnal.log,MA_FISC;TOTAL,OK;" & vbCrLf))
+        Dim probleme = TalraTor.ProcesareBonRaspuns(Fisier(".txt", "jurnal.log,MA_FISC;CUI;OP_PRINCIPAL,11234567;OK" & vbCrLf & "jurnal.log,MA_FISC;VINZARE,ER;RW_14" & vbCrLf & "jurnal.log,MA_FISC;TOTAL;OP_PRINCIPAL,1;OK" & vbCrLf))
         Dim problema = Assert.Single(probleme)
         Assert.Equal(2, problema.NumarLinie)
         Assert.Equal("jurnal.log,MA_FISC;VINZARE,ER;RW_14", problema.Continut)
@@ -15,11 +15,12 @@ Public Class BonTests
 
     <Fact>
     Public Sub RaspunsulTextFaraEroriSemnaleazaLiniileFaraOk()
-        Dim probleme = TalraTor.ProcesareBonRaspuns(Fisier(".txt", "jurnal.log,MA_FISC;CUI,OK;" & vbCrLf & vbCrLf & "jurnal.log,MA_FISC;VINZARE" & vbCrLf & "jurnal.log,MA_FISC;TOTAL,OK;"))
+        Dim probleme = TalraTor.ProcesareBonRaspuns(Fisier(".txt", "jurnal.log,MA_FISC;CUI;OP_PRINCIPAL,11234567;OK" & vbCrLf & vbCrLf & "jurnal.log,MA_FISC;VINZARE" & vbCrLf & "jurnal.log,MA_FISC;TOTAL;OP_PRINCIPAL,1;OK"))
         Dim problema = Assert.Single(probleme)
         Assert.Equal(2, problema.NumarLinie)
         Assert.Equal("jurnal.log,MA_FISC;VINZARE", problema.Continut)
 
+        Assert.Empty(TalraTor.ProcesareBonRaspuns(Fisier(".txt", "jurnal.log,MA_FISC;CUI;OP_PRINCIPAL,11234567;OK" & vbCrLf & "jurnal.log,MA_FISC;TOTAL;OP_PRINCIPAL,1;OK" & vbCrLf)))
         Assert.Empty(TalraTor.ProcesareBonRaspuns(Fisier(".txt", "")))
         Assert.Empty(TalraTor.ProcesareBonRaspuns(IO.Path.Combine(IO.Path.GetTempPath(), "nu-exista.txt")))
     End Sub

@@ -156,11 +156,13 @@ Module TalraTor
                 End If
             End If
         Catch ex As Exception
+            probleme.Add(New LinieCuProbleme With {.Continut = ex.Message})
         Finally
             dateRaspuns = Nothing
             liniiFisier = Nothing
         End Try
-        ' After an exception, the problems collected up to that point are returned.
+        ' After an exception, the problems collected up to that point are returned, followed by a
+        ' line with the exception's message.
         Return probleme
     End Function
 

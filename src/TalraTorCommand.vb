@@ -21,8 +21,9 @@ Public Class TalraTorCommand
     End Sub
 
     Public Sub SendCommandToDevice(ev As RaspunsComanda)
-        ' A second call while a command is running is ignored, and its callback never fires.
-        If bwComanda.IsBusy Then
+        ' A second call while a command is running, or after it has finished, is ignored, and its
+        ' callback never fires.
+        If bwComanda Is Nothing OrElse bwComanda.IsBusy Then
             Exit Sub
         End If
 
@@ -32,7 +33,7 @@ Public Class TalraTorCommand
         bwComanda.RunWorkerAsync(prm)
     End Sub
     Public Sub SendCommandToDevice(ev As RaspunsComandaComplet)
-        If bwComanda.IsBusy Then
+        If bwComanda Is Nothing OrElse bwComanda.IsBusy Then
             Exit Sub
         End If
 

@@ -224,11 +224,11 @@ Module TalraTor
         ''' Vom incerca sa procesam linia.
         If String.IsNullOrEmpty(linie) OrElse Not linie.TrimStart.StartsWith("{") Then Return linie
         Try
-            Dim cnp As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(linie)
-            If cnp IsNot Nothing Then
-                If cnp.ContainsKey("msg") AndAlso cnp("msg") IsNot Nothing Then
-                    Dim exp As String = Convert.ToString(cnp("msg"))
-                    If Not String.IsNullOrEmpty(exp) Then Return exp
+            Dim jObj As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(linie)
+            If jObj IsNot Nothing Then
+                If jObj.ContainsKey("msg") AndAlso jObj("msg") IsNot Nothing Then
+                    Dim msg As String = Convert.ToString(jObj("msg"))
+                    If Not String.IsNullOrEmpty(msg) Then Return msg
                 End If
             End If
         Catch ex As Exception
@@ -247,11 +247,11 @@ Module TalraTor
         If String.IsNullOrEmpty(linie) Then Return String.Empty
         If linie.TrimStart.StartsWith("{") Then
             Try
-                Dim cnp As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(linie)
+                Dim jObj As Dictionary(Of String, Object) = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(linie)
                 ' An error key holding an empty string returns an empty string, which callers
                 ' treat as no error.
-                If cnp IsNot Nothing AndAlso cnp.ContainsKey("error") AndAlso cnp("error") IsNot Nothing Then
-                    Return Convert.ToString(cnp("error"))
+                If jObj IsNot Nothing AndAlso jObj.ContainsKey("error") AndAlso jObj("error") IsNot Nothing Then
+                    Return Convert.ToString(jObj("error"))
                 End If
             Catch ex As Exception
             End Try
@@ -316,10 +316,10 @@ Module TalraTor
         End If
         ' Matches a first token such as the timestamp, then an upper-case level code, then the
         ' message. Lower-case codes or other levels do not match, and nivel stays empty.
-        Dim match2 As Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(input, "^\S+\s+(DBG|INF|WRN|ERR|FTL|PNC)\s+(.*)$")
-        If Not match2.Success Then Return CurataCoduriAnsi(linie).Trim
-        nivel = match2.Groups(1).Value
-        Dim mesaj As String = match2.Groups(2).Value
+        Dim match As Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(input, "^\S+\s+(DBG|INF|WRN|ERR|FTL|PNC)\s+(.*)$")
+        If Not match.Success Then Return CurataCoduriAnsi(linie).Trim
+        nivel = match.Groups(1).Value
+        Dim mesaj As String = match.Groups(2).Value
         Dim eroareLog As String = ExtrageCampEroareDinLog(mesaj)
         ' The leading space is required. When error= starts the message, index is -1 and the
         ' message comes back whole. Example: Failed at job-id=8000, file=0.txt error="Response:

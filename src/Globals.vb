@@ -524,8 +524,7 @@ Module TalraTor
             Next
             Return New ResponseStatusWithErrorMessage(Nothing, content)
         Else
-            Dim index As Integer = 0
-            Dim cote_tva, procente_tva As New List(Of String)
+            Dim cote_tva, unitati_masura As New List(Of String)
             Dim info_casa As New StatusDevice
             For Each linie As String In statusPrimit
                 ' Each label is matched case-insensitively at the start of the line. The value is
@@ -572,7 +571,7 @@ Module TalraTor
                 ' Raw "pozitia" lines containing % go to CoteTva, and all other "pozitia" lines go
                 ' to UnitatiMasura.
                 If linie.ToLower.StartsWith("pozitia") And linie.ToLower.Contains("%") Then cote_tva.Add(linie)
-                If linie.ToLower.StartsWith("pozitia") And Not linie.ToLower.Contains("%") Then procente_tva.Add(linie)
+                If linie.ToLower.StartsWith("pozitia") And Not linie.ToLower.Contains("%") Then unitati_masura.Add(linie)
                 If linie.ToLower.StartsWith("versiune driver") Then
                     Dim driver_version As String = linie.ToLower.Replace("versiune driver:", "").ToUpper.Trim
                     ' Only the text before the first slash is kept, so "A / B" gives "A".
@@ -590,10 +589,9 @@ Module TalraTor
                 If linie.ToLower.StartsWith("cloud inclus in licenta:") Then
                     info_casa.LicentaCloud = linie.Substring("cloud inclus in licenta:".Length).Trim
                 End If
-                index += 1
             Next
             info_casa.CoteTva = cote_tva
-            info_casa.UnitatiMasura = procente_tva
+            info_casa.UnitatiMasura = unitati_masura
             Return New ResponseStatusWithErrorMessage(info_casa, Nothing)
         End If
     End Function

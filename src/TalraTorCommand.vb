@@ -45,8 +45,8 @@ Public Class TalraTorCommand
     Private Sub bwComanda_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles bwComanda.DoWork
         Dim status = New StatusExecutie()
         status.Succes = True
-        Dim params = TryCast(e.Argument, ThParam)
-        If params Is Nothing Then
+        Dim prm = TryCast(e.Argument, ThParam)
+        If prm Is Nothing Then
             status.Succes = False
             status.Continut = New List(Of String)(New String() {"Nu au fost primite informatiile de param"})
             e.Result = status
@@ -54,15 +54,15 @@ Public Class TalraTorCommand
         End If
 
         ' The callbacks travel inside the result so the completion handler can reach them.
-        status.DelegateFunction = params.raspuns
-        status.DelegateComplet = params.raspunsComplet
+        status.DelegateFunction = prm.raspuns
+        status.DelegateComplet = prm.raspunsComplet
 
         Try
             Dim filename = IO.Path.Combine(Application.StartupPath, TalraTor.NumeFisierDriver)
             Dim proc = New Process()
             proc.StartInfo.WorkingDirectory = Application.StartupPath
             proc.StartInfo.FileName = filename
-            proc.StartInfo.Arguments = params.Params
+            proc.StartInfo.Arguments = prm.Params
             proc.StartInfo.UseShellExecute = False
             ' Both streams are read asynchronously, so a full pipe on one side cannot stall the
             ' driver.

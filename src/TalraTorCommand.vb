@@ -182,8 +182,6 @@ Public Class TalraTorCommand
             status.DelegateComplet.Invoke(status)
         ElseIf Not status.DelegateFunction Is Nothing Then
             status.DelegateFunction.Invoke(status.Continut)
-        Else
-
         End If
     End Sub
 
